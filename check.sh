@@ -10,6 +10,7 @@ if [ -n "$need" ]; then
     apt-get update -qq
     DEBIAN_FRONTEND=noninteractive apt-get install -y -qq $need
 fi
+. "$root/stubs/env.sh"
 display=
 [ -n "$DISPLAY" ] || display="xvfb-run -a"
 $display dotnet test "$root/001_mini/tests/mini.Tests.vbproj" --blame-hang-timeout 2min

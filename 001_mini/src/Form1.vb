@@ -257,6 +257,7 @@ Public Class Form1
             Button6.Enabled = False
         End If
 
+        refresh_ref.GUID_DEVCLASS_NET = New Guid("4d36e972-e325-11ce-bfc1-08002be10318")
         ' Disable runs before enable. If either step fails, the handler exits with the buttons
         ' still disabled.
         res = refresh_ref.DisableNetAdapter()
