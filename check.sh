@@ -6,6 +6,7 @@ root=$(cd "$(dirname "$0")" && pwd)
 need=
 command -v mono >/dev/null || need+=" mono-complete"
 command -v xvfb-run >/dev/null || need+=" xvfb"
+[ -n "$(fc-list :lang=ja 2>/dev/null)" ] || need+=" fonts-droid-fallback"
 if [ -n "$need" ]; then
     apt-get update -qq
     DEBIAN_FRONTEND=noninteractive apt-get install -y -qq $need
