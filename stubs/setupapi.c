@@ -13,7 +13,7 @@
 #define NET_CLASS "{4d36e972-e325-11ce-bfc1-08002be10318}"
 
 typedef struct { unsigned int Data1; unsigned short Data2, Data3; unsigned char Data4[8]; } GUID;
-typedef struct { int cbSize; GUID ClassGuid; int DevInst; int Reserved; } SP_DEVINFO_DATA;
+typedef struct { int cbSize; GUID ClassGuid; int DevInst; void *Reserved; } SP_DEVINFO_DATA;
 typedef struct { int cbSize; int InstallFunction; int StateChange; int Scope; int HwProfile; } SP_PROPCHANGE_PARAMS;
 
 struct device { char guid[40]; int enabled; char name[128]; };
@@ -80,7 +80,7 @@ void *SetupDiGetClassDevs(const GUID *cls, void *enumerator, void *parent, int f
 
 int SetupDiEnumDeviceInfo(DEVINFO *set, int index, SP_DEVINFO_DATA *data)
 {
-    if (index < 0 || index >= set->count)
+    if (data->cbSize != (int)sizeof *data || index < 0 || index >= set->count)
         return 0;
     data->ClassGuid = set->cls;
     data->DevInst = set->line[index];

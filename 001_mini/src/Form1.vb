@@ -130,6 +130,7 @@ Public Class Form1
         ' block netsh while this thread waits.
         Dim s As String = p.StandardOutput.ReadToEnd()
         p.WaitForExit()
+        p.Close()
         ' netsh printing nothing counts as success. Any other output goes to log_msg, which
         ' returns 1 only when the output is shown as an error.
         If s = "" Then
@@ -258,14 +259,14 @@ Public Class Form1
         End If
 
         refresh_ref.GUID_DEVCLASS_NET = New Guid("4d36e972-e325-11ce-bfc1-08002be10318")
-        ' Disable runs before enable. If either step fails, the handler exits with the buttons
-        ' still disabled.
+        ' Disable runs before enable. If either step fails, the buttons are enabled again and the
+        ' error text stays.
         res = refresh_ref.DisableNetAdapter()
         If res = False Then
             MessageBox.Show("ネットワーク接続の無効化に失敗しました", "IPChanger -Refresh", MessageBoxButtons.OK)
             TextBox7.Visible = True
             TextBox7.Text = "*** Error!! ***" & vbCrLf & "ネットワーク接続の無効化に失敗しました"
-            Exit Sub
+            GoTo Button_Enable
         End If
 
         res = refresh_ref.EnableNetAdapter()
@@ -273,13 +274,15 @@ Public Class Form1
             MessageBox.Show("ネットワーク接続の有効化に失敗しました", "IPChanger -Refresh", MessageBoxButtons.OK)
             TextBox7.Visible = True
             TextBox7.Text = "*** Error!! ***" & vbCrLf & "ネットワーク接続の有効化に失敗しました" & vbCrLf & "手動にて有効化してください"
-            Exit Sub
+            GoTo Button_Enable
         End If
+Button_Enable:
         Button2.Enabled = True
         Button3.Enabled = True
         Button5.Enabled = True
         Button1.Enabled = True
         If Button6.Enabled = False And Err_Flg = 0 Then Button6.Enabled = True
+        If res = False Then Exit Sub
         TextBox7.Visible = True
         TextBox7.Text = "接続有効化まで数秒かかることがあります。"
 

@@ -178,13 +178,13 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
-    Public Sub RefreshWithoutAnAdapterFailsAndKeepsTheButtonsDisabled()
+    Public Sub RefreshWithoutAnAdapterFailsAndEnablesTheButtonsAgain()
         File.WriteAllText("devices.txt", "{4d36e96b-e325-11ce-bfc1-08002be10318} enabled Keyboard" & vbLf)
         Open()
         _form.Button1.PerformClick()
         Assert.Equal("*** Error!! ***" & vbCrLf & "ネットワーク接続の無効化に失敗しました", _form.TextBox7.Text)
         Assert.Equal({"IPChanger -Refresh"}, _captions)
-        Assert.False(_form.Button1.Enabled Or _form.Button2.Enabled Or _form.Button6.Enabled)
+        Assert.True(_form.Button1.Enabled And _form.Button2.Enabled And _form.Button3.Enabled And _form.Button6.Enabled)
     End Sub
 
     <Fact>

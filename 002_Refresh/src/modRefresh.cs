@@ -43,7 +43,7 @@ namespace Refresh
 			public int cbSize;
 			public Guid ClassGuid;
 			public int DevInst;
-			public int Reserved;
+			public IntPtr Reserved;
 		}
 
 		[DllImport("setupapi.dll", EntryPoint = "SetupDiGetClassDevs")]
