@@ -18,7 +18,6 @@ namespace Refresh
 		public const int DICS_ENABLE = 1;
 		public const int DICS_DISABLE = 2;
 
-		private static System.IntPtr hDevInfo = System.IntPtr.Zero;
 		public struct SP_PROPCHANGE_PARAMS
 		{
 			public SP_CLASSINSTALL_HEADER ClassInstallHeader;
@@ -50,7 +49,7 @@ namespace Refresh
 		public static extern System.IntPtr SetupDiGetClassDevs(ref System.Guid ClassGuid, System.IntPtr Enumerator, System.IntPtr hWndParent, int Flags);
 
 		[DllImport("setupapi.dll", EntryPoint = "SetupDiEnumDeviceInfo")]
-		public static extern bool SetupDiEnumDeviceInfo(System.IntPtr DeviceInfoSet, int Supplies, ref SP_DEVINFO_DATA DeviceInfoData);
+		public static extern bool SetupDiEnumDeviceInfo(System.IntPtr DeviceInfoSet, int MemberIndex, ref SP_DEVINFO_DATA DeviceInfoData);
 
 		[DllImport("setupapi.dll", EntryPoint = "SetupDiDestroyDeviceInfoList")]
 		public static extern bool SetupDiDestroyDeviceInfoList(System.IntPtr DeviceInfoSet);
