@@ -41,8 +41,6 @@ Public Class Form1
         Dim fname As String = ComboBox1.Text
         Dim ret As Integer = 0    'NW_Change 戻り値
         Dim Err_Flg1 As Integer     'Error1 flg
-        Dim Err_Flg2 As Integer     'Error2 flg
-        Err_Flg2 = 0
         Err_Flg1 = 0
         TextBox7.Text = ""
         TextBox7.Visible = False
@@ -146,7 +144,6 @@ Public Class Form1
     Private Function log_msg(ByVal strMsg As String) As Integer
         Dim nRtn As Integer = 0
         Dim strPart As String = ""
-        Dim nReturn As Integer = 0
         Dim nStart As Integer = 0
         Dim nAdd As Integer = 0
         nAdd = strMsg.Length
