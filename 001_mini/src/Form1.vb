@@ -40,8 +40,8 @@ Public Class Form1
         Dim netshtxt As String = "netsh.log" '命令結果保存用
         Dim fname As String = ComboBox1.Text
         Dim ret As Integer = 0    'NW_Change 戻り値
-        Dim Err_Flg1 As Integer     'Error1 flg
-        Err_Flg1 = 0
+        Dim Err_Flg As Integer     'Error flg
+        Err_Flg = 0
         TextBox7.Text = ""
         TextBox7.Visible = False
         ' Repaints now so the cleared message and disabled buttons show before the blocking netsh
@@ -52,10 +52,10 @@ Public Class Form1
         Button3.Enabled = False
         Button5.Enabled = False
         Button1.Enabled = False
-        ' If Button6 was already disabled on entry, Err_Flg1 remembers that, so the end of this
+        ' If Button6 was already disabled on entry, Err_Flg remembers that, so the end of this
         ' handler does not re-enable it.
         If Button6.Enabled = False Then
-            Err_Flg1 = 1
+            Err_Flg = 1
         Else
             Button6.Enabled = False
         End If
@@ -85,7 +85,7 @@ Public Class Form1
         Button5.Enabled = True
         ' Button1 comes back only when Refresh.dll was found at load.
         If _Flg = 0 Then Button1.Enabled = True
-        If Button6.Enabled = False And Err_Flg1 = 0 Then Button6.Enabled = True
+        If Button6.Enabled = False And Err_Flg = 0 Then Button6.Enabled = True
     End Sub
 
     ''' <summary>
