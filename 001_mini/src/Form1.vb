@@ -37,7 +37,6 @@ Public Class Form1
     End Sub
 
     Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
-        Dim netshtxt As String = "netsh.log" '命令結果保存用
         Dim fname As String = ComboBox1.Text
         Dim ret As Integer = 0    'NW_Change 戻り値
         Dim Err_Flg As Integer     'Error flg
