@@ -218,14 +218,12 @@ Public Class Form1
     Private Sub Init_Comb()   ' 選択リストの初期化
 
         Dim SelText As String
-        Dim tmpSText As String
         ComboBox1.Items.Clear()
         ' Dir$ with a pattern starts the search, and each Dir$() with no arguments returns the
         ' next match until it returns "".
         SelText = Dir$("*.nsh")
         Do Until SelText = ""
-            tmpSText = System.IO.Path.GetFileNameWithoutExtension(SelText)
-            ComboBox1.Items.Add(tmpSText)
+            ComboBox1.Items.Add(System.IO.Path.GetFileNameWithoutExtension(SelText))
             SelText = Dir$()
         Loop
         ' The placeholder is set after the items are filled, so it shows as text rather than as a
